@@ -140,6 +140,8 @@ Public Class Inventory_ImportSupplierMaterialCode
         If Not Page.IsPostBack Then
             Dim dtEmpty As New DataTable
             ShowReport(dtEmpty)
+        ElseIf Request.Form(btnUpload.UniqueID) Is Nothing AndAlso Request.Form(btnImport.UniqueID) Is Nothing AndAlso Session("dtExcelData") IsNot Nothing Then
+            ShowReport(Session("dtExcelData"))   'the page select posted back
         End If
     End Sub
     Public Function SetListOFString(ByVal dtData As DataTable) As List(Of String())
