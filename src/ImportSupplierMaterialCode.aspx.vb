@@ -85,7 +85,9 @@ Public Class Inventory_ImportSupplierMaterialCode
 
         ClsWebInventory.Shops.InventoryDefault(objDB, objCnn, staffRoleID, ShopList, MsgBox)
 
-        InvId = Request.QueryString("InvenID")     'check User Select InvID
+        If IsNumeric(Request.QueryString("InvenID")) Then
+            InvId = Request.QueryString("InvenID")     'check User Select InvID
+        End If
 
 
         If Request.QueryString("InvenID") = 1 Then
@@ -106,7 +108,7 @@ Public Class Inventory_ImportSupplierMaterialCode
         End If
 
         If IsNumeric(Request.QueryString("TranferDocumentTypeID")) Then
-            RequestDocumentTypeID = Request.QueryString("TranferDocumentTypeID")
+            TranferDocumentTypeID = Request.QueryString("TranferDocumentTypeID")
         End If
 
         If IsNumeric(Request.QueryString("DocumentShopID")) Then
@@ -243,7 +245,7 @@ Public Class Inventory_ImportSupplierMaterialCode
         Dim objWri As New StringBuilder
 
         'Start Set Color header
-        objWri.Append("<table class=""adminlist"" cellspacing""1"">")
+        objWri.Append("<table class=""adminlist"" cellspacing=""1"">")
 
         objWri.Append("<thead>")
         objWri.Append("<tr style=""height:30px;"">")
@@ -261,7 +263,7 @@ Public Class Inventory_ImportSupplierMaterialCode
         objWri.Append("</tr>")
 
 
-        objWri.Append("<thead>")
+        objWri.Append("</thead>")
 
         'End Set Color header
 
@@ -367,6 +369,7 @@ Public Class Inventory_ImportSupplierMaterialCode
     End Sub
     Protected Sub btnUpload_Click(sender As Object, e As System.EventArgs) Handles btnUpload.Click
         Dim connectionString As String = ""
+        Dim connection As System.Data.OleDb.OleDbConnection = Nothing
 
         Try
             If FileUpload1.HasFile Then
@@ -383,7 +386,7 @@ Public Class Inventory_ImportSupplierMaterialCode
                     connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & path & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2"""
                 End If
 
-                Dim connection As System.Data.OleDb.OleDbConnection = New System.Data.OleDb.OleDbConnection(connectionString)
+                connection = New System.Data.OleDb.OleDbConnection(connectionString)
                 'Data Adapter
                 Dim command As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
                 command.CommandType = System.Data.CommandType.Text
@@ -413,6 +416,8 @@ Public Class Inventory_ImportSupplierMaterialCode
         Catch ex As Exception
             ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('!เกิดข้อผิลพลาดในการ  Upload File :" & ex.Message.ToString().Replace("'", "") & "');", True)
 
+        Finally
+            If connection IsNot Nothing Then connection.Close()
         End Try
     End Sub
 
