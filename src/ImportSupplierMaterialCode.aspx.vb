@@ -276,21 +276,20 @@ Public Class Inventory_ImportSupplierMaterialCode
             If objInv.ImportSupplierMaterial_LoadSupplierMaterialListFromArray(ListDataRowString, ListMapperSupplierMaterial, msg) Then
                 TotalItemSearch = ListMapperSupplierMaterial.Count
 
-                Dim PageCnt As String = String.Format("{0:N}", Math.Ceiling(TotalItemSearch / RowPerPage))
-                TotalPageSearch = Convert.ToDouble(PageCnt)
+                TotalPageSearch = Math.Ceiling(TotalItemSearch / RowPerPage)
 
 
                 If ddlDisplay > TotalPageSearch Then
                     ddlDisplay = TotalPageSearch
-                    SelectPageSearchStart = (TotalPageSearch - 1) * Convert.ToInt32(RowPerPage)
+                    SelectPageSearchStart = (TotalPageSearch - 1) * RowPerPage
                 Else
-                    SelectPageSearchStart = (ddlDisplay - 1) * Convert.ToInt32(RowPerPage)
+                    SelectPageSearchStart = (ddlDisplay - 1) * RowPerPage
                 End If
 
                 If ddlDisplay = TotalPageSearch Then
-                    SelectPageSearchEnd = Convert.ToInt32(TotalItemSearch) - 1
+                    SelectPageSearchEnd = TotalItemSearch - 1
                 Else
-                    SelectPageSearchEnd = SelectPageSearchStart + (Convert.ToInt32(RowPerPage) - 1)
+                    SelectPageSearchEnd = SelectPageSearchStart + (RowPerPage - 1)
                 End If
 
                 Dim CanInsertData As String = ""
