@@ -268,7 +268,7 @@ Public Class Inventory_ImportSupplierMaterialCode
         'End Set Color header
 
         objWri.Append("<tbody>")
-        Dim Rowclass As Boolean = True
+        Dim AllRowsCanInsert As Boolean = True
         Dim CanExecuteImportMapping1 As Boolean = True
 
         ListDataRowString = SetListOFString(dtData)
@@ -292,7 +292,7 @@ Public Class Inventory_ImportSupplierMaterialCode
                     SelectPageSearchEnd = SelectPageSearchStart + (RowPerPage - 1)
                 End If
 
-                Dim CanInsertData As String = ""
+                Dim RowStyle As String = ""
                 For Row = SelectPageSearchStart To SelectPageSearchEnd
                     If cnt = 0 Then
                         objWri.Append("<tr class=""row1"" >")
@@ -303,23 +303,23 @@ Public Class Inventory_ImportSupplierMaterialCode
                     End If
 
                     If Not ListMapperSupplierMaterial(Row).CanInsertData Then
-                        CanInsertData = "color: Red;"
-                        Rowclass = False
+                        RowStyle = "color: Red;"
+                        AllRowsCanInsert = False
                     Else
-                        CanInsertData = ""
+                        RowStyle = ""
                     End If
 
-                    objWri.Append("<td style=""text-align:center;" & CanInsertData & """>" & Row + 1 & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialCode.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).SupplierMaterialCode.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialName.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier1Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier2Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier3Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier4Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier5Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:center;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).UnitName.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:center;" & CanInsertData & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).ErrorText.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Row + 1 & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialCode.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).SupplierMaterialCode.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialName.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier1Code.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier2Code.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier3Code.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier4Code.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier5Code.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).UnitName.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).ErrorText.ToString()) & "</td>")
                     objWri.Append("</tr>")
                 Next
             End If
@@ -352,7 +352,7 @@ Public Class Inventory_ImportSupplierMaterialCode
         objWri.Append("</table>")
         responseText.InnerHtml = objWri.ToString()
 
-        If Rowclass = False Then
+        If AllRowsCanInsert = False Then
             btnImport.Enabled = False
             ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('!เกิดข้อผิลพลาดในการ Import File ตรวจสอบไฟล์ที่ใช้ในการ Import อีกครั้ง');", True)
 
