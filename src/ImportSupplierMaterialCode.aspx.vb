@@ -310,16 +310,16 @@ Public Class Inventory_ImportSupplierMaterialCode
                     End If
 
                     objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Row + 1 & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialCode.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).SupplierMaterialCode.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialName.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier1Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier2Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier3Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier4Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier5Code.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).UnitName.ToString()) & "</td>")
-                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).ErrorText.ToString()) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialCode) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).SupplierMaterialCode) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).MaterialName) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier1Code) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier2Code) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier3Code) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier4Code) & "</td>")
+                    objWri.Append("<td style=""text-align:left;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).Supplier5Code) & "</td>")
+                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).UnitName) & "</td>")
+                    objWri.Append("<td style=""text-align:center;" & RowStyle & """>" & Server.HtmlEncode(ListMapperSupplierMaterial(Row).ErrorText) & "</td>")
                     objWri.Append("</tr>")
                 Next
             End If
@@ -413,7 +413,7 @@ Public Class Inventory_ImportSupplierMaterialCode
             End If
 
         Catch ex As Exception
-            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('!เกิดข้อผิลพลาดในการ  Upload File :" & ex.Message.ToString().Replace("'", "") & "');", True)
+            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('!เกิดข้อผิลพลาดในการ  Upload File :" & ex.Message.Replace("'", "") & "');", True)
 
         Finally
             If connection IsNot Nothing Then connection.Close()
@@ -449,7 +449,7 @@ Public Class Inventory_ImportSupplierMaterialCode
 
             End If
         Catch ex As Exception
-            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('!เกิดข้อผิลพลาดในการ Import File " & ex.Message.ToString().Replace("'", "") & "');", True)
+            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('!เกิดข้อผิลพลาดในการ Import File " & ex.Message.Replace("'", "") & "');", True)
         End Try
     End Sub
 
