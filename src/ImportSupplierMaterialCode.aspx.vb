@@ -375,13 +375,13 @@ Public Class Inventory_ImportSupplierMaterialCode
 
 
                 Dim strFileName As String = System.IO.Path.GetFileName(FileUpload1.PostedFile.FileName)
-                Dim strCName As String = System.IO.Path.GetExtension(FileUpload1.PostedFile.FileName)
+                Dim strExtension As String = System.IO.Path.GetExtension(FileUpload1.PostedFile.FileName)
                 Dim path As String = Server.MapPath("~/App_Data/" & strFileName)
                 FileUpload1.SaveAs(path)
 
-                If (strCName = ".xls") Then
+                If (strExtension = ".xls") Then
                     connectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & path & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=2"""
-                ElseIf (strCName = ".xlsx") Then
+                ElseIf (strExtension = ".xlsx") Then
                     connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & path & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2"""
                 End If
 
